@@ -93,12 +93,12 @@ Public Class TextBoxEx
             Case tbFormats.UnsignedFixedPointNumber
                 Detalles = " números con coma decimal fija sin signo. El número de decimales se debe especificar en la propiedad Decimals"
                 Me.TextAlign = HorizontalAlignment.Right
-                Str = ControlKeys & Asc(".")
+                Str = ControlKeys & "."
                 If m.WParam.ToInt32 = Asc(",") Then
                     m.WParam = New System.IntPtr(Asc(CbDecSeparator))
                 End If
                 If m.WParam.ToInt32 = Asc(".") Then
-                    m.WParam = New System.IntPtr(Asc("."))
+                    m.WParam = New System.IntPtr(Asc(CbDecSeparator))
                 End If
 
                 ComprobarPosicion(Str)

@@ -16,6 +16,8 @@ Public Class TextBoxExTests
     <InlineData(tbFormats.UnsignedFloatingPointNumber, "-1.2,3", "1,23")>
     <InlineData(tbFormats.SignedFloatingPointNumber, "-1.5", "-1,5")>
     <InlineData(tbFormats.UnsignedFixedPointNumber, "12,345", "12,34")>
+    <InlineData(tbFormats.UnsignedFixedPointNumber, "12,344", "12,34")>
+    <InlineData(tbFormats.UnsignedFixedPointNumber, "12.345", "12,34")>
     <InlineData(tbFormats.SignedFixedPointNumber, "-1.234", "-1,23")>
     <InlineData(tbFormats.HexadecNumber, "1fG", "1f")>
     <InlineData(tbFormats.OctalNumber, "789", "7")>
