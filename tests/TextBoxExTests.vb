@@ -141,12 +141,13 @@ Public Class TextBoxExTests
 
     <Fact>
     Public Sub DeshabilitadaSePintaConSusColores()
-        Dim caja As New CajaDePrueba With {.Text = "hola", .BackColorDisabled = Color.Blue}
+        Dim caja As New CajaDePrueba With {.Text = "hola", .BackColorDisabled = Color.Blue, .ForeColorDisabled = Color.Red}
         caja.Enabled = False
         Assert.True(caja.PintaElUsuario)
         Dim lienzo As New Bitmap(caja.Width, caja.Height)
         caja.Pintar(lienzo)
         Assert.Equal(Color.Blue.ToArgb(), lienzo.GetPixel(caja.Width - 2, 1).ToArgb())
+        Assert.Contains(Enumerable.Range(0, lienzo.Width * lienzo.Height), Function(i) lienzo.GetPixel(i Mod lienzo.Width, i \ lienzo.Width).ToArgb() = Color.Red.ToArgb())
         caja.Enabled = True
         Assert.False(caja.PintaElUsuario)
     End Sub
