@@ -114,7 +114,7 @@ Public Class TextBoxEx
             Case Else
                 Str = okValues
         End Select
-        If Str.IndexOf(Chr(m.WParam.ToInt32)) >= 0 Then
+        If Str.IndexOf(ChrW(m.WParam.ToInt32)) >= 0 Then
             Return True
         Else
             Return False
@@ -472,6 +472,7 @@ Public Class TextBoxEx
     ''' Reapplies the style of CbTipoTexto after the focus handlers have changed the back color.
     ''' </summary>
     Protected Overrides Sub OnValidating(ByVal e As System.ComponentModel.CancelEventArgs)
+        MyBase.OnValidating(e)
         If (Me.Text.Length = 0 And _CbEsRequerido = True) Then
             ErrorP.SetError(Me, "Un dato es requerido aquí")
             Me.Focus()
@@ -552,6 +553,7 @@ Public Class TextBoxEx
 
                 End Select
         End Select
+        MyBase.OnKeyPress(e)
     End Sub
 #Region "Deshabilitado"
 
@@ -597,8 +599,11 @@ Public Class TextBoxEx
             brush = New SolidBrush(ForeColorDisabled)
             Dim bsb As New SolidBrush(BackColorDisabled)
             e.Graphics.FillRectangle(bsb, 0.0F, 0.0F, Width, Height)
+            bsb.Dispose()
         End If
         e.Graphics.DrawString(Me.Text, Me.Font, brush, rectF, sf)
+        brush.Dispose()
+        sf.Dispose()
 
     End Sub
 
@@ -612,8 +617,8 @@ Public Class TextBoxEx
 
     Private Sub CbTextBox_Enter(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Enter
 
-        ' Enter and GotFocus both apply the editing highlight; LostFocus restores white. A
-        ' disabled box keeps its colors.
+        ' Enter and GotFocus both apply the editing highlight; LostFocus restores white, except on a
+        ' read-only box, whose colors OnValidating reapplies. A disabled box keeps its colors.
         If Me.Enabled Then Me.BackColor = Color.FromArgb(255, 246, 216)
     End Sub
     Private Sub TextBoxEx_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.GotFocus
@@ -621,7 +626,7 @@ Public Class TextBoxEx
 
     End Sub
     Private Sub CbTextBox_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.LostFocus
-        If Me.Enabled Then Me.BackColor = Color.White
+        If Me.Enabled And Not Me.ReadOnly Then Me.BackColor = Color.White
 
     End Sub
 

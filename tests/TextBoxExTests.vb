@@ -10,6 +10,7 @@ Public Class TextBoxExTests
     <InlineData(tbFormats.NoSpacedAlphaNumeric, "a b-1", "ab-1")>
     <InlineData(tbFormats.SpacedAlphabetic, "ñá b1", "ñá b")>
     <InlineData(tbFormats.NoSpacedAlphabetic, "ñá b1", "ñáb")>
+    <InlineData(tbFormats.NoSpacedAlphabetic, "a€b", "ab")>
     <InlineData(tbFormats.UnsignedNumber, "-1a2", "12")>
     <InlineData(tbFormats.SignedNumber, "-1-2", "-12")>
     <InlineData(tbFormats.SignedNumber, "1-2", "12")>
@@ -26,8 +27,11 @@ Public Class TextBoxExTests
     Public Sub TecleoFiltradoPorFormato(ByVal formato As tbFormats, ByVal tecleado As String, ByVal esperado As String)
         Dim caja As New CajaDePrueba With {.CbUserValues = "SN"}
         caja.CbFormat = formato
+        Dim recibidas As String = ""
+        AddHandler caja.KeyPress, Sub(origen, e) recibidas &= e.KeyChar
         caja.Teclear(tecleado)
         Assert.Equal(esperado, caja.Text)
+        Assert.Equal(esperado, recibidas)
     End Sub
 
     <Fact>
@@ -121,8 +125,11 @@ Public Class TextBoxExTests
         Assert.Equal("", caja.MensajeDeError)
         caja.Text = ""
         caja.Focus()
+        Dim validada As Boolean = False
+        AddHandler caja.Validating, Sub(origen, e) validada = True
         otra.Focus()
         Assert.Equal("Un dato es requerido aquí", caja.MensajeDeError)
+        Assert.True(validada)
     End Sub
 
     <Fact>
