@@ -242,16 +242,15 @@ Public Class TextBoxEx
             ' so characters the format refuses are dropped silently.
             Dim chArray() As Char = Value.ToCharArray
             Dim windowsMessage As System.Windows.Forms.Message
-            Dim wParam As IntPtr = New IntPtr(0)
+            Dim lParam As IntPtr = New IntPtr(0)
             Dim car As Char
-            Dim lParam As IntPtr
+            Dim wParam As IntPtr
 
             MyBase.Text = ""
             For Each car In chArray
-                lParam = New IntPtr(Asc(car))
-                ' WM_CHAR; the character code goes in the third argument, the WParam slot, which
-                ' validar reads.
-                windowsMessage = System.Windows.Forms.Message.Create(Me.Handle, 258, lParam, wParam)
+                wParam = New IntPtr(Asc(car))
+                ' WM_CHAR, with the character code in WParam, which validar reads.
+                windowsMessage = System.Windows.Forms.Message.Create(Me.Handle, 258, wParam, lParam)
                 If validar(windowsMessage) Then
                     MyBase.Text += car.ToString
                 End If
@@ -615,7 +614,7 @@ Public Class TextBoxEx
 
 #End Region
 
-    Private Sub CbTextBox_Enter(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Enter
+    Private Sub TextBoxEx_Enter(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Enter
 
         ' Enter and GotFocus both apply the editing highlight; LostFocus restores white, except on a
         ' read-only box, whose colors OnValidating reapplies. A disabled box keeps its colors.
@@ -625,7 +624,7 @@ Public Class TextBoxEx
         If Me.Enabled Then Me.BackColor = Color.FromArgb(255, 246, 216)
 
     End Sub
-    Private Sub CbTextBox_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.LostFocus
+    Private Sub TextBoxEx_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.LostFocus
         If Me.Enabled And Not Me.ReadOnly Then Me.BackColor = Color.White
 
     End Sub
