@@ -16,9 +16,9 @@ Public Class TextBoxEx
     ''' Backspace, tab and carriage return are appended to every allowed set so editing and
     ''' navigation keys always pass.
     ''' </summary>
-    Protected ControlKeys As String = Microsoft.VisualBasic.Chr(8) & _
-                                Microsoft.VisualBasic.Chr(9) & _
-                                Microsoft.VisualBasic.Chr(13)
+    Protected ControlKeys As String = ControlChars.Back & _
+                                ControlChars.Tab & _
+                                ControlChars.Cr
     Protected mUserValues As String
     Protected mDecSeparator As Char = ","c
     Protected mDecimals As Byte = 2
@@ -457,7 +457,7 @@ Public Class TextBoxEx
 
                         ' Replaces the real text with asterisks of the same length; the original
                         ' content is not kept.
-                        .Text = New String(CChar("*"), Len(.Text))
+                        .Text = New String("*"c, Len(.Text))
                         .ForeColor = Color.Red
                         .BackColor = Color.FromArgb(223, 228, 244)
                         .ReadOnly = True
@@ -499,7 +499,7 @@ Public Class TextBoxEx
 
                     If .Text <> "" Then
 
-                        .Text = New String(CChar("*"), Len(.Text))
+                        .Text = New String("*"c, Len(.Text))
                         .ForeColor = Color.Red
                         .BackColor = Color.FromArgb(223, 228, 244)
                         .ReadOnly = True
@@ -534,23 +534,14 @@ Public Class TextBoxEx
             Case tbFormats.BynaryNumber
                 ' In binary format Enter is consumed and turned into a Tab so focus moves to the
                 ' next control.
-                If e.KeyChar = Chr(13) Then
+                If e.KeyChar = ControlChars.Cr Then
                     e.Handled = True
                     SendKeys.Send("{tab}")
                 End If
-                If InStr("1234567890" & ControlKeys, Chr(AscW(e.KeyChar))) = 0 Then
-                    e.KeyChar = Chr(0)
+                If InStr("1234567890" & ControlKeys, e.KeyChar) = 0 Then
+                    e.KeyChar = ControlChars.NullChar
                     MsgBox("Solo se admiten numeros", MsgBoxStyle.Critical, "Error")
-                Else
-                    e.KeyChar = Chr(AscW(e.KeyChar))
                 End If
-                Select Case Chr(AscW(e.KeyChar))
-                    Case Chr(8)
-                        e.KeyChar = Chr(AscW(e.KeyChar))
-                    Case Chr(13)
-                        e.KeyChar = Chr(AscW(e.KeyChar))
-
-                End Select
         End Select
         MyBase.OnKeyPress(e)
     End Sub

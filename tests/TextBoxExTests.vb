@@ -37,7 +37,7 @@ Public Class TextBoxExTests
     <Fact>
     Public Sub TeclasDeControlPasanYLosNumerosSeAlineanALaDerecha()
         Dim caja As New CajaDePrueba(tbFormats.SignedNumber)
-        caja.Teclear("12" & Chr(8) & "3")
+        caja.Teclear("12" & ControlChars.Back & "3")
         Assert.Equal("13", caja.Text)
         Assert.Equal(HorizontalAlignment.Right, caja.TextAlign)
     End Sub
@@ -183,7 +183,7 @@ Public Class TextBoxExTests
                                    If caja.Text = "" Then
                                        caja.DarFocoALaVentana()
                                        caja.Focus()
-                                       caja.Teclear("1" & Chr(13))
+                                       caja.Teclear("1" & ControlChars.Cr)
                                    Else
                                        reloj.Stop()
                                        enfocada = caja.Formulario.ActiveControl
