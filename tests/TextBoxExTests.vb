@@ -1,7 +1,8 @@
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
-''' One test a job of JOBS.md, then the sign, separator, decimals and conversion rules they rest on.
+''' One test for each use of the control, then the sign, separator, decimals and conversion rules
+''' they rest on.
 ''' </summary>
 Public Class TextBoxExTests
 
